@@ -196,6 +196,10 @@ Public Class NetworkTools
   Public Shared Sub String2IP(ByVal s As String, ByRef parts As Integer(), ByRef mask As Integer)
   parts = {255, 255, 255, 255}
   mask = 32
+  ' "a.b.c.d/m" is the form IP2String writes; without "/m" the mask stays 32.
+  Dim ipAndMask = s.Split("/"c)
+  parts = ipAndMask(0).Split("."c).Select(Function(p) CInt(p)).ToArray()
+  If ipAndMask.Length > 1 Then mask = CInt(ipAndMask(1))
   End Sub
 
   Public Shared Function GetIPbyDNS(ByVal hostname As String, logger As Logging.AdvancedLogger) As String

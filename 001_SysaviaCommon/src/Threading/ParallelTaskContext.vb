@@ -152,20 +152,36 @@ Namespace Threading
   Public Class TaskNotFoundException
     Inherits ParallelTaskException
 
+    Public Sub New(ByVal taskID As Integer, ByVal message As String)
+      MyBase.New(taskID, message)
+    End Sub
+
   End Class
 
   Public Class TaskAlreadyStartedException
     Inherits ParallelTaskException
+
+    Public Sub New(ByVal taskID As Integer, ByVal message As String)
+      MyBase.New(taskID, message)
+    End Sub
 
   End Class
 
   Public Class TaskNotCancellableException
     Inherits ParallelTaskException
 
+    Public Sub New(ByVal taskID As Integer, ByVal message As String)
+      MyBase.New(taskID, message)
+    End Sub
+
   End Class
 
   Public Class TaskStillRunningException
     Inherits ParallelTaskException
+
+    Public Sub New(ByVal taskID As Integer, ByVal message As String)
+      MyBase.New(taskID, message)
+    End Sub
 
   End Class
 

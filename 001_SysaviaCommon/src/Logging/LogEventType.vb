@@ -1,0 +1,9 @@
+Namespace Logging
+
+  Public Enum LogEventType
+    Information
+    Warning
+    [Error]
+  End Enum
+
+End Namespace

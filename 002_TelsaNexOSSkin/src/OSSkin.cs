@@ -521,7 +521,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_skinStyle = value;
-				_refreshState |= SkinContext.RefreshFlags.ColorChanged | SkinContext.RefreshFlags.ColorTableChanged;
+				_refreshState |= SkinContext.RefreshFlags.Skin | SkinContext.RefreshFlags.SystemColors;
 
 				if ( _context != null )
 				{
@@ -603,7 +603,7 @@ namespace TelsaNex.OSSkin
 					}
 				}
 
-				_refreshState |= SkinContext.RefreshFlags.ContextChanged | SkinContext.RefreshFlags.ColorTableChanged | SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Redraw | SkinContext.RefreshFlags.SystemColors | SkinContext.RefreshFlags.Controls;
 
 				if ( null != _context )
 				{
@@ -713,7 +713,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_showMDIMenu = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -738,7 +738,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_showFocusCues = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -816,7 +816,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_customBkrdPaint = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -841,7 +841,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_skinToggleButtons = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -866,7 +866,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_skinFlatStyles = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -891,7 +891,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_toolStripStyle = value;
-				_refreshState |= SkinContext.RefreshFlags.LogoChanged | SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.ToolStrips | SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -916,7 +916,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_shadowStyle = value;
-				_refreshState |= SkinContext.RefreshFlags.ShaddowChanged;
+				_refreshState |= SkinContext.RefreshFlags.Shadow;
 
 				if ( _context != null )
 				{
@@ -941,7 +941,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_shadowVisible = value;
-				_refreshState |= SkinContext.RefreshFlags.ShaddowChanged;
+				_refreshState |= SkinContext.RefreshFlags.Shadow;
 
 				if ( _context != null )
 				{
@@ -966,7 +966,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_textShadowVisible = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -991,7 +991,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_enableAeroOptz = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -1016,7 +1016,7 @@ namespace TelsaNex.OSSkin
 			set
 			{
 				_enableAeroTrans = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -1044,7 +1044,7 @@ namespace TelsaNex.OSSkin
 				// are applied only when the context is created and in the TargetControls and
 				// SkinCommonDialogs setters.
 				_hookSysDrawing = value;
-				_refreshState |= SkinContext.RefreshFlags.ColorTableChanged | SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.SystemColors | SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -1071,7 +1071,7 @@ namespace TelsaNex.OSSkin
 				// The value is passed through unchanged, like HookSystemDrawing, without the
 				// target or mode overrides.
 				_hookSysColors = value;
-				_refreshState |= SkinContext.RefreshFlags.ColorTableChanged | SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.SystemColors | SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -1098,7 +1098,7 @@ namespace TelsaNex.OSSkin
 				// The value is passed through unchanged, like HookSystemDrawing. It defaults to
 				// false, unlike the other hooks.
 				_hookVisualStyles = value;
-				_refreshState |= SkinContext.RefreshFlags.ColorTableChanged | SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.SystemColors | SkinContext.RefreshFlags.Controls;
 
 				if ( _context != null )
 				{
@@ -1125,7 +1125,7 @@ namespace TelsaNex.OSSkin
 				// Only the TargetControls flag is raised, so fonts are re-evaluated when the
 				// targeted controls refresh.
 				_useSystemFonts = value;
-				_refreshState |= SkinContext.RefreshFlags.TargetControls;
+				_refreshState |= SkinContext.RefreshFlags.Controls;
 
 				if ( null != _context )
 				{

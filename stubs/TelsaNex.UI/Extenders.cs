@@ -2,6 +2,7 @@
 // renderer and settings they are given and invalidate their window when these change.
 using System;
 using System.Windows.Forms;
+using TelsaNex.UI.Interop;
 
 namespace TelsaNex.UI
 {
@@ -17,7 +18,7 @@ namespace TelsaNex.UI
 		public WinFormsExtenderControl(IntPtr handle)
 		{
 			_handle = handle;
-			_control = Control.FromHandle(handle);
+			_control = NativeMethods.ControlFromHandle(handle);
 			EraseBackground = true;
 		}
 

@@ -49,7 +49,7 @@ namespace TelsaNex.UI.Interop
 
 		public static bool RedrawWindow(IntPtr hWnd, IntPtr lprcUpdate, IntPtr hrgnUpdate, uint flags)
 		{
-			Control control = Control.FromHandle(hWnd);
+			Control control = ControlFromHandle(hWnd);
 			if(control == null)
 			{
 				return false;
@@ -64,7 +64,7 @@ namespace TelsaNex.UI.Interop
 
 		public static IntPtr GetParent(IntPtr hWnd)
 		{
-			Control control = Control.FromHandle(hWnd);
+			Control control = ControlFromHandle(hWnd);
 			return control != null && control.Parent != null ? control.Parent.Handle : IntPtr.Zero;
 		}
 
@@ -72,6 +72,22 @@ namespace TelsaNex.UI.Interop
 		{
 			HookManager.TrademarkFlags = flags;
 			return flags;
+		}
+
+		/// <summary>
+		/// Control.FromHandle, but null for a native window: Mono's throws InvalidCastException for
+		/// a NativeWindow that belongs to no control.
+		/// </summary>
+		internal static Control ControlFromHandle(IntPtr hWnd)
+		{
+			try
+			{
+				return Control.FromHandle(hWnd);
+			}
+			catch(InvalidCastException)
+			{
+				return null;
+			}
 		}
 
 		/// <summary>

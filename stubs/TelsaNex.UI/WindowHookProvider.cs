@@ -70,7 +70,7 @@ namespace TelsaNex.UI
 
 		public void HookWindow(IntPtr handle, bool childControls)
 		{
-			Control control = Control.FromHandle(handle);
+			Control control = NativeMethods.ControlFromHandle(handle);
 			if(control != null)
 			{
 				Hook(control, childControls, false);
@@ -79,7 +79,7 @@ namespace TelsaNex.UI
 
 		public void UnHookWindow(IntPtr handle, bool childControls)
 		{
-			Control control = Control.FromHandle(handle);
+			Control control = NativeMethods.ControlFromHandle(handle);
 			if(childControls && control != null)
 			{
 				foreach(Control child in control.Controls)

@@ -9,11 +9,11 @@ namespace TelsaNex.UI
 {
 	public class SkinRenderer : ISystemRenderer, IUXThemeRenderer, IDisposable
 	{
-		private VisualStyleSkin _skin;
-
+		/// <summary>
+		/// Nothing is drawn, so the skin is not kept.
+		/// </summary>
 		public SkinRenderer(VisualStyleSkin skin)
 		{
-			_skin = skin;
 		}
 
 		public bool EraseControlBackground { get; set; }
@@ -50,7 +50,6 @@ namespace TelsaNex.UI
 
 		public void Dispose()
 		{
-			_skin = null;
 		}
 	}
 

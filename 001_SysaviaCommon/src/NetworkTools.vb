@@ -30,8 +30,8 @@ Public Class NetworkTools
     Try
 
       Dim result = False
-      Const firstAttemptCode = 49200
-      Const secondAttemptCode = 53
+      Const firstAttemptCode = SecurityProtocolType.Tls12
+      Const secondAttemptCode = SecurityProtocolType.Tls
       ' Swaps SecurityProtocol between the two codes: the first code becomes the second, and any
       ' other value becomes the first.
       Dim newCode = If(CInt(ServicePointManager.SecurityProtocol) = firstAttemptCode, secondAttemptCode, firstAttemptCode)
@@ -75,7 +75,7 @@ Public Class NetworkTools
                                Optional timeout As Integer = 2500) As Boolean
   Try
   Dim result As Boolean = False
-  Dim PingClass As System.Net.NetworkInformation.Ping = New System.Net.NetworkInformation.Ping()
+  Using PingClass As System.Net.NetworkInformation.Ping = New System.Net.NetworkInformation.Ping()
     Const PingData As String = "0123456789ABCDEF"
     ' The payload is 16 ASCII characters, so the system code page gives the same 16 bytes.
     Dim PingBuffer() As Byte = Encoding.[Default].GetBytes(PingData)
@@ -94,6 +94,7 @@ Public Class NetworkTools
       logger.LogInfo(("Connection unreachable while retrieving host versions. Check your network settings and the integrity of the following string: " + IPorHostname))
       End If
     End If
+  End Using
 
   Return result
   Catch ex As Exception
@@ -223,9 +224,9 @@ Public Class NetworkTools
   Catch ex1 As Exception
   logger.LogWarning("Failed to compose an address with the domain extension. Trying to resolve the host name...")
 
-  ' The fallback returns the local machine's host name, not an address and not the requested
-  ' host.
-  Return System.Net.Dns.GetHostName()
+  ' The fallback resolves the host name's addresses directly: an IP address needs no lookup, and a
+  ' name that doesn't resolve throws to the handler below.
+  Return System.Net.Dns.GetHostAddresses(hostname)(0).ToString()
   End Try
   Catch ex As Exception
   logger.LogException(ex, True)

@@ -20,11 +20,11 @@ Public Class NetworkAndThreadingTests
   Public Sub AllowAllCerts_SwapsTheSecurityProtocolAfterAFailedPing()
     Dim before = ServicePointManager.SecurityProtocol, err As String = Nothing
     Try
-      ServicePointManager.SecurityProtocol = CType(49200, SecurityProtocolType)
+      ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
       NetworkTools.AllowAllCerts("no-such-host.invalid", err, _logger)
-      Assert.Equal(53, CInt(ServicePointManager.SecurityProtocol))
+      Assert.Equal(SecurityProtocolType.Tls, ServicePointManager.SecurityProtocol)
       NetworkTools.AllowAllCerts("no-such-host.invalid", err, _logger)
-      Assert.Equal(49200, CInt(ServicePointManager.SecurityProtocol))
+      Assert.Equal(SecurityProtocolType.Tls12, ServicePointManager.SecurityProtocol)
     Finally
       ServicePointManager.SecurityProtocol = before
     End Try
@@ -49,6 +49,7 @@ Public Class NetworkAndThreadingTests
     Assert.Equal(32, mask)
 
     Assert.True(IPAddress.IsLoopback(IPAddress.Parse(NetworkTools.GetIPbyDNS("localhost", _logger))))
+    Assert.Null(NetworkTools.GetIPbyDNS("no-such-host.invalid", _logger))
   End Sub
 
   <Fact>

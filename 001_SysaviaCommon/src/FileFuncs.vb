@@ -9,7 +9,7 @@ Public Class FileFuncs
     ' stays relative.
     Dim basePath As String = path.Substring(0, path.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
 
-    Dim documentNamec = ""
+    Dim candidateName = ""
     Dim found = False
     Dim count = 0
 
@@ -18,8 +18,8 @@ Public Class FileFuncs
 
       ' The plain name is tried first, then name_1, name_2 and so on. Example: "report.pdf"
       ' becomes "report_1.pdf".
-      documentNamec = If(count > 0, String.Format("{0}_{1}", documentName, count), documentName)
-      path = String.Format("{0}{1}{2}", basePath, documentNamec, documentExtension)
+      candidateName = If(count > 0, String.Format("{0}_{1}", documentName, count), documentName)
+      path = String.Format("{0}{1}{2}", basePath, candidateName, documentExtension)
       ' This only checks for the file; nothing is created, so the name is free only at the
       ' moment of the check.
       found = Not File.Exists(path)

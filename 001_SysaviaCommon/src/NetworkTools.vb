@@ -30,11 +30,11 @@ Public Class NetworkTools
     Try
 
       Dim result = False
-      Const firstAttemptCode = SecurityProtocolType.Tls12
-      Const secondAttemptCode = SecurityProtocolType.Tls
-      ' Swaps SecurityProtocol between the two codes: the first code becomes the second, and any
+      Const firstAttemptProtocol = SecurityProtocolType.Tls12
+      Const secondAttemptProtocol = SecurityProtocolType.Tls
+      ' Swaps SecurityProtocol between the two protocols: the first becomes the second, and any
       ' other value becomes the first.
-      Dim newCode = If(CInt(ServicePointManager.SecurityProtocol) = firstAttemptCode, secondAttemptCode, firstAttemptCode)
+      Dim newProtocol = If(ServicePointManager.SecurityProtocol = firstAttemptProtocol, secondAttemptProtocol, firstAttemptProtocol)
 
       BypassCertificateCheck()
 
@@ -54,7 +54,7 @@ Public Class NetworkTools
       ' whole process.
       If (result = False) Then
         SetCipherSuiteAllowAllCerts(True, logger)
-        ServicePointManager.SecurityProtocol = CType(newCode, SecurityProtocolType)
+        ServicePointManager.SecurityProtocol = newProtocol
       End If
 
     Catch ex As Exception

@@ -1122,7 +1122,7 @@ namespace TelsaNex.OSSkin
 			}
 			set
 			{
-				// Only the TargetControls flag is raised, so fonts are re-evaluated when the
+				// Only the Controls flag is raised, so fonts are re-evaluated when the
 				// targeted controls refresh.
 				_useSystemFonts = value;
 				_refreshState |= SkinContext.RefreshFlags.Controls;

@@ -929,7 +929,7 @@ namespace TelsaNex.OSSkin
 					byte[] buff = new byte[16384];
 					do
 					{
-						bytesRead = deflateStream.Read(buff, 0, 16384);
+						bytesRead = deflateStream.Read(buff, 0, buff.Length);
 						memoryStream.Write(buff, 0, bytesRead);
 					}
 					while(bytesRead != 0);
